@@ -86,7 +86,7 @@ Public Class Localizer
 
         Dim translations = _provider.LoadTranslations(_languageID, Keys.ToArray)
 
-        For Each item In translations
+        For Each item As Object In translations
             MyBase.Item(item.Key) = item.Value
         Next
     End Sub
@@ -98,7 +98,7 @@ Public Class Localizer
 
         Dim translations = _provider.LoadTranslations(_languageID, keys)
 
-        For Each item In translations
+        For Each item As Object In translations
             MyBase.Item(item.Key) = item.Value
         Next
     End Sub
@@ -113,7 +113,7 @@ Public Class Localizer
         ' For example, "App.MainForm." becomes "App.MainForm.%".
         Dim translations = _provider.LoadTranslationsByFilter(_languageID, baseKey & "%")
 
-        For Each item In translations
+        For Each item As Object In translations
             MyBase.Item(item.Key) = item.Value
         Next
     End Sub
