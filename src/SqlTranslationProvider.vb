@@ -18,8 +18,8 @@ Public Class SqlTranslationProvider
 
 #Region "ctor"
     Public Sub New(connectionString As String)
-        ' Uses columns Key, Text, LanguageID and UserDefined.
-        Me.New(connectionString, "", "Key", "Text", "LanguageID", "UserDefined")
+        ' Uses table Translations with columns Key, Text, LanguageID and UserDefined.
+        Me.New(connectionString, "Translations", "Key", "Text", "LanguageID", "UserDefined")
     End Sub
 
     Public Sub New(connectionString As String, sqlTableName As String, sqlKeyColumn As String, sqlValueColumn As String,
