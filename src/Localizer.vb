@@ -450,7 +450,7 @@ ToolboxItem(False)>
 Public Class AdditionalLocalizerEntry
     Implements IComponent
 
-    Private _name As String = String.Empty
+    Private _name As String
 
     <Browsable(False),
     DefaultValue("")>
@@ -464,8 +464,8 @@ Public Class AdditionalLocalizerEntry
             Return _name
         End Get
         Set(ByVal value As String)
-            ' When there is no Site, Name never returns Nothing, because the field starts empty
-            ' and Nothing is stored as an empty string.
+            ' The field starts as Nothing, so a new entry gets its "MessageN" name from the
+            ' collection; Nothing assigned later is stored as an empty string.
             If value Is Nothing Then
                 value = String.Empty
             End If

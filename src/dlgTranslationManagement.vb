@@ -34,6 +34,9 @@ Public Class dlgTranslationManagement
         ' Add any initialization after the InitializeComponent() call.
         _nls = nls
         Me.Text = Me.Text + contextCaption
+        ' Making btnCancel the CancelButton gave it the DialogResult Cancel, which closes the dialog
+        ' on every click; btnCancel_Click decides that itself.
+        btnCancel.DialogResult = Windows.Forms.DialogResult.None
     End Sub
 
     Protected Overrides Sub OnLoad(e As System.EventArgs)
