@@ -50,6 +50,7 @@ Public Class LocalizerResourceManager
         If _resourceSets.ContainsKey(culture.Name) Then Return _resourceSets.Item(culture.Name)
         ' The base set supplies the untranslated values that seed new keys in the store.
         Dim rs As ResourceSet = MyBase.InternalGetResourceSet(culture, createIfNotExists, tryParents)
+        If rs Is Nothing Then Return Nothing
 
         ' Now create a new LocalizerResourceSet
         Dim localizerRsm As LocalizerResourceSet = New LocalizerResourceSet(_localizer, _baseName, rs)
@@ -101,6 +102,7 @@ Public Class LocalizerComponentResourceManager
 
         If _resourceSets.ContainsKey(culture.Name) Then Return _resourceSets.Item(culture.Name)
         Dim rs As ResourceSet = MyBase.InternalGetResourceSet(culture, createIfNotExists, tryParents)
+        If rs Is Nothing Then Return Nothing
 
         ' Now create a new LocalizerResourceSet
         Dim localizerRsm As LocalizerResourceSet = New LocalizerResourceSet(_localizer, _type.FullName, rs)

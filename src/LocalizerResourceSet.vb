@@ -80,7 +80,7 @@ Public Class LocalizerResourceSet
     End Function
 
     ''' <summary>
-    ''' Only Current translates. Entry, Key and Value return the base enumerator's values unchanged.
+    ''' Current, Entry and Value translate. Key returns the base enumerator's key unchanged.
     ''' </summary>
     Private Class LocalizerResourceSetEnumerator
         Implements IDictionaryEnumerator
@@ -97,7 +97,7 @@ Public Class LocalizerResourceSet
 
         Public ReadOnly Property Entry() As System.Collections.DictionaryEntry Implements System.Collections.IDictionaryEnumerator.Entry
             Get
-                Return _baseEnumerator.Entry
+                Return DirectCast(Current, DictionaryEntry)
             End Get
         End Property
 
@@ -109,7 +109,7 @@ Public Class LocalizerResourceSet
 
         Public ReadOnly Property Value() As Object Implements System.Collections.IDictionaryEnumerator.Value
             Get
-                Return _baseEnumerator.Value
+                Return Entry.Value
             End Get
         End Property
 

@@ -45,6 +45,13 @@ Public Class FormTests
         Assert.Equal(3, resources.GetObject("Count"))
         Assert.Equal("Goodbye", resources.Localizer("ZENTATOR.Localizer.Tests.Strings.Farewell"))
         Assert.False(resources.Localizer.ContainsKey("ZENTATOR.Localizer.Tests.Strings.Count"))
+
+        Dim french As New CultureInfo("fr")
+        Assert.Null(resources.GetResourceSet(french, True, False))
+        Dim values As New Dictionary(Of Object, Object)
+        Dim entry = resources.GetResourceSet(french, True, True).GetEnumerator()
+        While entry.MoveNext() : values(entry.Key) = entry.Value : End While
+        Assert.Equal("Hallo", values("Greeting"))
     End Sub
 
     <Fact>
@@ -54,6 +61,14 @@ Public Class FormTests
             Assert.Equal("Translations...", form.btnTranslate.Text)
             Assert.Equal("Translations...", form._NlsComponent.Localizer("Example.Form1.btnTranslate.Text"))
             Assert.False(form._NlsComponent.Localizer.ContainsKey("Example.Form1.btnTranslate.Location"))
+
+            Dim french As New CultureInfo("fr")
+            Dim resources As ComponentResourceManager = Nothing
+            form._NlsComponent.OverrideResourceManager(GetType(Form1), form, resources)
+            Assert.Null(resources.GetResourceSet(french, True, False))
+            Dim label As New Label
+            resources.ApplyResources(label, "lblGreeting", french)
+            Assert.Equal("Hallo", label.Text)
         End Using
     End Sub
 
