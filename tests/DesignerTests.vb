@@ -39,14 +39,14 @@ Public Class DesignerTests
     End Function
 
     <Fact>
-    Public Sub J14_LoadingAddsTheComponentOnce()
+    Public Sub LoadingAddsTheComponentOnce()
         Assert.Equal({"_NlsComponent"}, LoadedComponents(Sub(host, root) Return))
         Assert.Equal({"existing"}, LoadedComponents(Sub(host, root) host.CreateComponent(GetType(LocalizerComponent), "existing")))
         Assert.Empty(LoadedComponents(Sub(host, root) root.EnableNlsTranslationMenu = False))
     End Sub
 
     <Fact>
-    Public Sub J15_SecondComponentIsRefused()
+    Public Sub SecondComponentIsRefused()
         Using surface As New DesignSurface(GetType(FormTranslatable))
             Dim host = CType(surface.GetService(GetType(IDesignerHost)), IDesignerHost)
             host.CreateComponent(GetType(LocalizerComponent), "first")
@@ -55,7 +55,7 @@ Public Class DesignerTests
     End Sub
 
     <Fact>
-    Public Sub J16_SerializerWiresTheResourceManager()
+    Public Sub SerializerWiresTheResourceManager()
         Using surface As New DesignSurface(GetType(FormTranslatable))
             Dim host = CType(surface.GetService(GetType(IDesignerHost)), IDesignerHost)
             Dim component = host.CreateComponent(GetType(LocalizerComponent), "_NlsComponent")

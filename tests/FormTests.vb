@@ -38,7 +38,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J8_ResourceManagerTranslatesStrings()
+    Public Sub ResourceManagerTranslatesStrings()
         Dim resources As New LocalizerResourceManager("ZENTATOR.Localizer.Tests.Strings", GetType(FormTests).Assembly)
         Assert.Equal("Hallo", resources.GetString("Greeting"))
         Assert.Equal("Goodbye", resources.GetString("Farewell"))
@@ -55,7 +55,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J9_FormShowsStoredTranslations()
+    Public Sub FormShowsStoredTranslations()
         Using form As New Form1
             Assert.Equal("Hallo", form.lblGreeting.Text)
             Assert.Equal("Translations...", form.btnTranslate.Text)
@@ -73,7 +73,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J10_AdditionalMessages()
+    Public Sub AdditionalMessages()
         Using form As New Form1
             Assert.Equal("Hinweis", form.lblHint.Text)
             Dim text As String = Nothing
@@ -93,7 +93,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J11_ManagerListsKeysOfFormAndChildren()
+    Public Sub ManagerListsKeysOfFormAndChildren()
         Using form As New Form1
             form.Controls.Add(New ChildPanel)
             Dim listed As String() = Nothing
@@ -112,7 +112,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J12_OkWritesOnlyChangedEntriesAndCancelAsksFirst()
+    Public Sub OkWritesOnlyChangedEntriesAndCancelAsksFirst()
         Dim texts As New Localizer(1, "Deutsch", _provider) From {{"K.changed", "old"}, {"K.same", "same"}}
         Dim saidSo As Boolean
         Using New User(Sub(dialog) User.Edit(dialog, 0, "new"),
@@ -140,7 +140,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J13_SystemMenuCommandOpensTheManager()
+    Public Sub SystemMenuCommandOpensTheManager()
         Dim wndProc = GetType(Form).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
         For Each setting In {"on", "EnableNlsTranslationMenu", "DisableNlsTranslationMenu"}
             Using form As New Form1 With {.EnableNlsTranslationMenu = setting <> "EnableNlsTranslationMenu"}

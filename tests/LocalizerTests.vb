@@ -13,7 +13,7 @@ Public Class LocalizerTests
     End Sub
 
     <Fact>
-    Public Sub J1_IndexerStoresDefaultsAndNeverOverwrites()
+    Public Sub IndexerStoresDefaultsAndNeverOverwrites()
         Dim l As New Localizer(1, "en")
         Assert.Equal("d", l("a", "d"))
         Assert.Equal("d", l("a", "other"))
@@ -27,7 +27,7 @@ Public Class LocalizerTests
     End Sub
 
     <Fact>
-    Public Sub J2_LoadReplacesDefaultsFromTheStore()
+    Public Sub LoadReplacesDefaultsFromTheStore()
         Dim l As New Localizer(1, "en", _provider)
         l.AddKey("F.a", "default")
         l.AddKey("missing", "default")
@@ -44,7 +44,7 @@ Public Class LocalizerTests
     End Sub
 
     <Fact>
-    Public Sub J2_NothingLoadsWithoutProviderOrLanguage()
+    Public Sub NothingLoadsWithoutProviderOrLanguage()
         Dim noLanguage As New Localizer(0, "none", _provider)
         noLanguage.LoadAllTranslationsWithBaseKey("F.")
         noLanguage.LoadTranslationKeys("F.a")
@@ -57,7 +57,7 @@ Public Class LocalizerTests
     End Sub
 
     <Fact>
-    Public Sub J3_UpdateWritesThroughTheProvider()
+    Public Sub UpdateWritesThroughTheProvider()
         Dim l As New Localizer(1, "en", _provider)
         l.AddKey("F.a")
         l.UpdateTranslation("F.a", "A-new")
@@ -69,7 +69,7 @@ Public Class LocalizerTests
     End Sub
 
     <Fact>
-    Public Sub J4_StaticLookupFallsBackToDefaultThenKey()
+    Public Sub StaticLookupFallsBackToDefaultThenKey()
         Localizer.SetDefaults(1, "en", _provider)
         Assert.Equal("A1", Localizer.GetValue("F.a", "default"))
         Assert.Equal("default", Localizer.GetValue("missing", "default"))
@@ -78,7 +78,7 @@ Public Class LocalizerTests
     End Sub
 
     <Fact>
-    Public Sub J5_MergeLetsLaterLocalizersWin()
+    Public Sub MergeLetsLaterLocalizersWin()
         Dim first As New Localizer(1, "en", _provider) From {{"a", "1"}, {"b", "1"}}
         Dim second As New Localizer(1, "en") From {{"b", "2"}}
         Dim merged = Localizer.Merge(first, second)
@@ -91,7 +91,7 @@ Public Class LocalizerTests
     End Sub
 
     <Fact>
-    Public Sub J7_SqlCeProviderWithBothConstructors()
+    Public Sub SqlCeProviderWithBothConstructors()
         CheckProvider(_provider, Function() New SqlCeConnection(_connectionString))
         Dim other = NewSdf()
         CheckProvider(New SqlCeTranslationProvider(other, "Translations", "Key", "Text", "LanguageID", "UserDefined"), Function() New SqlCeConnection(other))

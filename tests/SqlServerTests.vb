@@ -27,7 +27,7 @@ Public Class SqlServerTests
     End Sub
 
     <Fact>
-    Public Sub J6_SqlProviderWithBothConstructors()
+    Public Sub SqlProviderWithBothConstructors()
         CheckProvider(New SqlTranslationProvider(_connectionString), Function() New SqlConnection(_connectionString))
         Execute(New SqlConnection(_connectionString), "DELETE FROM [Translations]", Seed)
         CheckProvider(New SqlTranslationProvider(_connectionString, "Translations", "Key", "Text", "LanguageID", "UserDefined"), Function() New SqlConnection(_connectionString))

@@ -47,7 +47,7 @@ Module Store
     End Function
 
     ''' <summary>
-    ''' The four jobs of a provider on a seeded store: load by keys, load by filter with "*", update
+    ''' What a provider does on a seeded store: load by keys, load by filter with "*", update
     ''' of an existing row and insert of a missing one, both marked user-defined.
     ''' </summary>
     Sub CheckProvider(provider As ITranslationProvider, newConnection As Func(Of Object))
