@@ -180,16 +180,16 @@ Public Class Localizer
         Dim langID = localizers(0).LanguageID
         If localizers.Any(Function(n) n.LanguageID <> langID) Then Throw New InvalidOperationException("You may not merge Localizer with different languages")
 
-        Dim l As New Localizer(localizers(0).LanguageID, localizers(0).LanguageName, localizers(0).Provider)
+        Dim merged As New Localizer(localizers(0).LanguageID, localizers(0).LanguageName, localizers(0).Provider)
 
         ' Later localizers overwrite earlier ones for a key that appears in both.
-        For Each m In localizers
-            For Each k In m.Keys
-                l(k) = m(k)
+        For Each source In localizers
+            For Each key In source.Keys
+                merged(key) = source(key)
             Next
         Next
 
-        Return l
+        Return merged
     End Function
 
 #End Region
@@ -248,44 +248,44 @@ Public NotInheritable Class LocalizerComponent
     End Function
 
     Public Sub ShowTranslationManagerWindow(recurseControls As Boolean)
-        Dim lz As New List(Of Localizer)
+        Dim localizers As New List(Of Localizer)
 
         ' Recursion applies only when the owner is a Control. Otherwise only this component's own
         ' localizer is shown.
         If recurseControls AndAlso TypeOf _owner Is Control Then
-            CollectLocalizerInControls(DirectCast(_owner, Control), True, lz)
+            CollectLocalizerInControls(DirectCast(_owner, Control), True, localizers)
         Else
-            lz.Add(Me._resourceManager.Localizer)
+            localizers.Add(Me._resourceManager.Localizer)
         End If
 
         ' Merge throws on an empty array, so the method returns early when no localizer was found.
-        If lz.Count = 0 Then Return
+        If localizers.Count = 0 Then Return
 
         ' Merge throws InvalidOperationException if the collected localizers have different
         ' language IDs.
-        Dim dlg As New dlgTranslationManagement(_type.FullName, Localizer.Merge(lz.ToArray))
+        Dim dlg As New dlgTranslationManagement(_type.FullName, Localizer.Merge(localizers.ToArray))
         dlg.ShowDialog()
     End Sub
 
     Public Shared Sub ShowTranslationManagerWindow(ctrl As Control, recurseControls As Boolean)
-        Dim lz As New List(Of Localizer)
-        CollectLocalizerInControls(ctrl, recurseControls, lz)
+        Dim localizers As New List(Of Localizer)
+        CollectLocalizerInControls(ctrl, recurseControls, localizers)
 
-        If lz.Count = 0 Then Return
+        If localizers.Count = 0 Then Return
 
-        Dim dlg As New dlgTranslationManagement(ctrl.GetType.FullName, Localizer.Merge(lz.ToArray))
+        Dim dlg As New dlgTranslationManagement(ctrl.GetType.FullName, Localizer.Merge(localizers.ToArray))
         dlg.ShowDialog()
     End Sub
 
     Private Shared Sub CollectLocalizerInControls(ctrl As Control, recurseControls As Boolean, allLocalizer As List(Of Localizer))
         ' Only fields declared with exactly the type LocalizerComponent are found, including
         ' private ones.
-        For Each localieComponent As LocalizerComponent In From field In ctrl.GetType.GetFields(System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance)
+        For Each localizerComponent As LocalizerComponent In From field In ctrl.GetType.GetFields(System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance)
                                      Where field.FieldType Is GetType(LocalizerComponent)
                                      Select field.GetValue(ctrl)
             ' Localizer does not override Equals, so this check is by reference. It stops a
             ' localizer that is reachable from several controls from being merged twice.
-            If Not allLocalizer.Contains(localieComponent.Localizer) Then allLocalizer.Add(localieComponent.Localizer)
+            If Not allLocalizer.Contains(localizerComponent.Localizer) Then allLocalizer.Add(localizerComponent.Localizer)
 
         Next
 
@@ -325,8 +325,8 @@ Public NotInheritable Class LocalizerComponent
 
         Public Overridable Sub AddRange(entries() As AdditionalLocalizerEntry)
 
-            For Each b In entries
-                List.Add(b)
+            For Each entry In entries
+                List.Add(entry)
             Next
 
         End Sub
@@ -386,8 +386,7 @@ Public NotInheritable Class LocalizerComponent
         Public Overridable Sub Remove(ByVal entry As AdditionalLocalizerEntry)
             ' Removing an entry that is not present is silently ignored, because CollectionBase
             ' would throw ArgumentException for it.
-            If List.Contains(entry) = False Then
-            Else
+            If List.Contains(entry) Then
                 List.Remove(entry)
             End If
 
@@ -412,7 +411,7 @@ Public NotInheritable Class LocalizerComponent
         Protected Overrides Sub OnInsert(ByVal index As Integer, ByVal value As Object)
             Dim newEntry As AdditionalLocalizerEntry
             newEntry = CType(value, AdditionalLocalizerEntry)
-            If Equals(newEntry.Name, Nothing) Then
+            If newEntry.Name Is Nothing Then
                 newEntry.Name = GetNextKey()
             End If
             MyBase.OnInsert(index, value)
@@ -422,7 +421,7 @@ Public NotInheritable Class LocalizerComponent
         Protected Overrides Sub OnSet(ByVal index As Integer, ByVal oldValue As Object, ByVal newValue As Object)
             Dim newEntry As AdditionalLocalizerEntry
             newEntry = CType(newValue, AdditionalLocalizerEntry)
-            If Equals(newEntry.Name, Nothing) Then
+            If newEntry.Name Is Nothing Then
                 newEntry.Name = GetNextKey()
             End If
 
@@ -436,7 +435,7 @@ Public NotInheritable Class LocalizerComponent
         Private Function GetNextKey() As String
             Dim prefix As String = "Message"
             Dim i As Integer = 1
-            While Me.OfType(Of AdditionalLocalizerEntry).Any(Function(ane) ane.Name = prefix & i)
+            While Me.OfType(Of AdditionalLocalizerEntry).Any(Function(entry) entry.Name = prefix & i)
                 i += 1
             End While
             Return prefix & i
