@@ -13,13 +13,13 @@ Public Class LocalizerComponentSerializer
     Public Overrides Function Deserialize(ByVal manager As IDesignerSerializationManager, ByVal codeObject As Object) As Object
         ' hack to remove our old statements that were invalidly serialized to form's resource, we now add it elsewhere
 
-        Dim p As CodeStatementCollection = TryCast(codeObject, CodeStatementCollection)
-        If p IsNot Nothing Then
+        Dim statements As CodeStatementCollection = TryCast(codeObject, CodeStatementCollection)
+        If statements IsNot Nothing Then
             ' ToList takes a snapshot, so removing statements does not change the collection while
             ' it is enumerated. A statement is dropped by method name alone, whatever object it
             ' targets.
-            For Each j In (From expr In p.OfType(Of CodeExpressionStatement)() Select expr, invoke = TryCast(expr.Expression, CodeMethodInvokeExpression) Where invoke IsNot Nothing AndAlso (invoke.Method.MethodName = "OverrideResourceManager" OrElse invoke.Method.MethodName = "AssignAdditionalLocalizerVariable" OrElse invoke.Method.MethodName = "ApplyResources") Select expr).ToList
-                p.Remove(j)
+            For Each generated In (From expr In statements.OfType(Of CodeExpressionStatement)() Select expr, invoke = TryCast(expr.Expression, CodeMethodInvokeExpression) Where invoke IsNot Nothing AndAlso (invoke.Method.MethodName = "OverrideResourceManager" OrElse invoke.Method.MethodName = "AssignAdditionalLocalizerVariable" OrElse invoke.Method.MethodName = "ApplyResources") Select expr).ToList
+                statements.Remove(generated)
             Next
         End If
 
@@ -42,42 +42,41 @@ Public Class LocalizerComponentSerializer
         ' Any result that is not a statement collection is returned without the extra calls.
         If Not (TypeOf codeObject Is CodeStatementCollection) Then Return codeObject
 
-        Dim myinstance As LocalizerComponent = value
-        Dim c As CodeStatementCollection = codeObject
-        Dim h As IDesignerHost = manager.GetService(GetType(IDesignerHost))
+        Dim component As LocalizerComponent = value
+        Dim statements As CodeStatementCollection = codeObject
         ' The site name is also the generated field name, so this yields a reference such as
         ' Me.localizer1.
-        Dim p As CodeFieldReferenceExpression = New CodeFieldReferenceExpression(New CodeThisReferenceExpression, myinstance.Site.Name)
-        Dim d As CodeTypeDeclaration = manager.GetService(GetType(CodeTypeDeclaration))
-        Dim targetTypeExpression As CodeTypeOfExpression = New CodeTypeOfExpression(d.Name)
+        Dim componentField As CodeFieldReferenceExpression = New CodeFieldReferenceExpression(New CodeThisReferenceExpression, component.Site.Name)
+        Dim declaration As CodeTypeDeclaration = manager.GetService(GetType(CodeTypeDeclaration))
+        Dim targetTypeExpression As CodeTypeOfExpression = New CodeTypeOfExpression(declaration.Name)
         ' The resources local is passed as an out argument, so the call can replace the resource
         ' manager that later ApplyResources calls use.
         Dim out As New CodeDirectionExpression(FieldDirection.Out, New CodeVariableReferenceExpression("resources"))
-        Dim fcn As CodeMethodInvokeExpression = New CodeMethodInvokeExpression(p, "OverrideResourceManager", New CodeExpression() {targetTypeExpression, New CodeThisReferenceExpression, out})
+        Dim overrideCall As CodeMethodInvokeExpression = New CodeMethodInvokeExpression(componentField, "OverrideResourceManager", New CodeExpression() {targetTypeExpression, New CodeThisReferenceExpression, out})
         ' Inserting at index 0 makes the call run before any of the component's own property
         ' statements.
-        c.Insert(0, New CodeExpressionStatement(fcn))
+        statements.Insert(0, New CodeExpressionStatement(overrideCall))
 
         ' copy the ApplyResources calls that precede OverrideResourceManager in InitializeComponent
-        Dim m As CodeMemberMethod = (From t In d.Members.OfType(Of CodeMemberMethod)() Where t.Name = "InitializeComponent").FirstOrDefault
+        Dim initializeComponent As CodeMemberMethod = (From member In declaration.Members.OfType(Of CodeMemberMethod)() Where member.Name = "InitializeComponent").FirstOrDefault
         Dim i As Integer
         ' This scans the InitializeComponent already in the type and stops at the first
         ' OverrideResourceManager. Any ApplyResources call found before that point ran against the
         ' original manager. Each one is appended again after the override, so it runs once more
         ' through the localizing manager.
-        For i = 0 To m.Statements.Count - 1
-            Dim st As CodeExpressionStatement = TryCast(m.Statements(i), CodeExpressionStatement)
-            If st IsNot Nothing Then
-                Dim invoke As CodeMethodInvokeExpression = TryCast(st.Expression, CodeMethodInvokeExpression)
+        For i = 0 To initializeComponent.Statements.Count - 1
+            Dim statement As CodeExpressionStatement = TryCast(initializeComponent.Statements(i), CodeExpressionStatement)
+            If statement IsNot Nothing Then
+                Dim invoke As CodeMethodInvokeExpression = TryCast(statement.Expression, CodeMethodInvokeExpression)
                 If invoke IsNot Nothing AndAlso invoke.Method.MethodName = "OverrideResourceManager" Then
                     Exit For
                 End If
                 If invoke IsNot Nothing AndAlso invoke.Method.MethodName = "ApplyResources" Then
-                    Dim cc As New CodeExpressionStatement
+                    Dim copy As New CodeExpressionStatement
                     ' The expression is deep-copied so that no CodeDom node belongs to two
                     ' statement trees.
-                    cc.Expression = Clone(st.Expression)
-                    c.Add(cc)
+                    copy.Expression = Clone(statement.Expression)
+                    statements.Add(copy)
                 End If
             End If
         Next
@@ -94,27 +93,26 @@ Public Class LocalizerComponentSerializer
             Return Nothing
         End If
         If code.GetType Is GetType(CodeMethodInvokeExpression) Then
-            Dim cc As CodeMethodInvokeExpression = CType(code, CodeMethodInvokeExpression)
-            Dim m As CodeExpression = Clone(cc.Method)
-            Dim p As IEnumerable(Of CodeExpression) = From n In cc.Parameters.OfType(Of CodeExpression)() Select Clone(n)
-            Return New CodeMethodInvokeExpression(CType(Clone(cc.Method), CodeMethodReferenceExpression), p.ToArray)
+            Dim invoke As CodeMethodInvokeExpression = CType(code, CodeMethodInvokeExpression)
+            Dim parameters As IEnumerable(Of CodeExpression) = From parameter In invoke.Parameters.OfType(Of CodeExpression)() Select Clone(parameter)
+            Return New CodeMethodInvokeExpression(CType(Clone(invoke.Method), CodeMethodReferenceExpression), parameters.ToArray)
         ElseIf code.GetType Is GetType(CodeThisReferenceExpression) Then
             Return New CodeThisReferenceExpression
         ElseIf code.GetType Is GetType(CodeFieldReferenceExpression) Then
-            Dim f As CodeFieldReferenceExpression = CType(code, CodeFieldReferenceExpression)
-            Return New CodeFieldReferenceExpression(Clone(f.TargetObject), f.FieldName)
+            Dim field As CodeFieldReferenceExpression = CType(code, CodeFieldReferenceExpression)
+            Return New CodeFieldReferenceExpression(Clone(field.TargetObject), field.FieldName)
         ElseIf code.GetType Is GetType(CodeVariableReferenceExpression) Then
-            Dim f As CodeVariableReferenceExpression = CType(code, CodeVariableReferenceExpression)
-            Return New CodeVariableReferenceExpression(f.VariableName)
+            Dim variable As CodeVariableReferenceExpression = CType(code, CodeVariableReferenceExpression)
+            Return New CodeVariableReferenceExpression(variable.VariableName)
         ElseIf code.GetType Is GetType(CodeMethodReferenceExpression) Then
-            Dim f As CodeMethodReferenceExpression = CType(code, CodeMethodReferenceExpression)
-            Return New CodeMethodReferenceExpression(Clone(f.TargetObject), f.MethodName)
+            Dim method As CodeMethodReferenceExpression = CType(code, CodeMethodReferenceExpression)
+            Return New CodeMethodReferenceExpression(Clone(method.TargetObject), method.MethodName)
         ElseIf code.GetType Is GetType(CodePrimitiveExpression) Then
-            Dim f As CodePrimitiveExpression = CType(code, CodePrimitiveExpression)
-            Return New CodePrimitiveExpression(f.Value)
+            Dim primitive As CodePrimitiveExpression = CType(code, CodePrimitiveExpression)
+            Return New CodePrimitiveExpression(primitive.Value)
         ElseIf code.GetType Is GetType(CodePropertyReferenceExpression) Then
-            Dim f As CodePropertyReferenceExpression = CType(code, CodePropertyReferenceExpression)
-            Return New CodePropertyReferenceExpression(Clone(f.TargetObject), f.PropertyName)
+            Dim [property] As CodePropertyReferenceExpression = CType(code, CodePropertyReferenceExpression)
+            Return New CodePropertyReferenceExpression(Clone([property].TargetObject), [property].PropertyName)
         End If
         Throw New NotSupportedException("Code expression " & code.GetType.Name & " is not supported")
     End Function
