@@ -36,7 +36,7 @@ Public Class LocalizerResourceManager
         ' base name plus "." are loaded, e.g. "ZENTATOR.App.Form1." for base name
         ' "ZENTATOR.App.Form1".
         If _localizer Is Nothing Then
-            _localizer = New Localizer(DirectCast(Nothing, ITranslationProvider))
+            _localizer = New Localizer()
             _localizer.LoadAllTranslationsWithBaseKey(_baseName & ".")
         End If
     End Sub
@@ -53,11 +53,11 @@ Public Class LocalizerResourceManager
         If rs Is Nothing Then Return Nothing
 
         ' Now create a new LocalizerResourceSet
-        Dim localizerRsm As LocalizerResourceSet = New LocalizerResourceSet(_localizer, _baseName, rs)
+        Dim localizerSet As LocalizerResourceSet = New LocalizerResourceSet(_localizer, _baseName, rs)
         ' After this, repeated lookups for the same culture name return the same wrapper and do
         ' not query the base manager again.
-        _resourceSets.Add(culture.Name, localizerRsm)
-        Return localizerRsm
+        _resourceSets.Add(culture.Name, localizerSet)
+        Return localizerSet
     End Function
 
 End Class
@@ -87,7 +87,7 @@ Public Class LocalizerComponentResourceManager
 
     Public Sub LoadTranslations()
         If _localizer Is Nothing Then
-            _localizer = New Localizer(DirectCast(Nothing, ITranslationProvider))
+            _localizer = New Localizer()
             ' The prefix must match the one passed to LocalizerResourceSet below, or loaded
             ' translations would never be found.
             _localizer.LoadAllTranslationsWithBaseKey(_type.FullName & ".")
@@ -105,9 +105,9 @@ Public Class LocalizerComponentResourceManager
         If rs Is Nothing Then Return Nothing
 
         ' Now create a new LocalizerResourceSet
-        Dim localizerRsm As LocalizerResourceSet = New LocalizerResourceSet(_localizer, _type.FullName, rs)
-        _resourceSets.Add(culture.Name, localizerRsm)
-        Return localizerRsm
+        Dim localizerSet As LocalizerResourceSet = New LocalizerResourceSet(_localizer, _type.FullName, rs)
+        _resourceSets.Add(culture.Name, localizerSet)
+        Return localizerSet
     End Function
 
 End Class

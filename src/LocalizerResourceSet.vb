@@ -27,41 +27,41 @@ Public Class LocalizerResourceSet
     End Function
 
     Public Overrides Function GetObject(ByVal name As String) As Object
-        Dim e As Object = _baseResourceSet.GetObject(name)
+        Dim value As Object = _baseResourceSet.GetObject(name)
         ' Images and other non-string values bypass the store and are never added to it.
-        If e IsNot Nothing AndAlso e.GetType IsNot GetType(String) Then
-            Return e
+        If value IsNot Nothing AndAlso value.GetType IsNot GetType(String) Then
+            Return value
         End If
         ' Example: base name "ZENTATOR.App.Form1" and name "label1.Text" give the key
         ' "ZENTATOR.App.Form1.label1.Text".
-        Dim nameWithKey As String = _baseNameField & "." & name.ToString
+        Dim nameWithKey As String = _baseNameField & "." & name
         If _localizer.ContainsKey(nameWithKey) Then Return _localizer(nameWithKey)
         ' Only non-null values are added, so a missing name creates no key.
-        If e IsNot Nothing Then
-            _localizer.AddKey(nameWithKey, e)
+        If value IsNot Nothing Then
+            _localizer.AddKey(nameWithKey, value)
         End If
-        Return e
+        Return value
     End Function
 
     Public Overrides Function GetObject(ByVal name As String, ByVal ignoreCase As Boolean) As Object
         ' ignoreCase applies only to the base lookup. The store key uses the name exactly as
         ' passed.
-        Dim e As Object = _baseResourceSet.GetObject(name, ignoreCase)
-        If e IsNot Nothing AndAlso e.GetType IsNot GetType(String) Then
-            Return e
+        Dim value As Object = _baseResourceSet.GetObject(name, ignoreCase)
+        If value IsNot Nothing AndAlso value.GetType IsNot GetType(String) Then
+            Return value
         End If
-        Dim nameWithKey As String = _baseNameField & "." & name.ToString
+        Dim nameWithKey As String = _baseNameField & "." & name
         If _localizer.ContainsKey(nameWithKey) Then Return _localizer(nameWithKey)
-        If e IsNot Nothing Then
-            _localizer.AddKey(nameWithKey, e)
+        If value IsNot Nothing Then
+            _localizer.AddKey(nameWithKey, value)
         End If
-        Return e
+        Return value
     End Function
 
     Public Overrides Function GetString(ByVal name As String) As String
         ' Unlike GetObject, there is no type check here.
         Dim s As String = _baseResourceSet.GetString(name)
-        Dim nameWithKey As String = _baseNameField & "." & name.ToString
+        Dim nameWithKey As String = _baseNameField & "." & name
         If _localizer.ContainsKey(nameWithKey) Then Return _localizer(nameWithKey)
         If s IsNot Nothing Then
             _localizer.AddKey(nameWithKey, s)
@@ -71,7 +71,7 @@ Public Class LocalizerResourceSet
 
     Public Overrides Function GetString(ByVal name As String, ByVal ignoreCase As Boolean) As String
         Dim s As String = _baseResourceSet.GetString(name, ignoreCase)
-        Dim nameWithKey As String = _baseNameField & "." & name.ToString
+        Dim nameWithKey As String = _baseNameField & "." & name
         If _localizer.ContainsKey(nameWithKey) Then Return _localizer(nameWithKey)
         If s IsNot Nothing Then
             _localizer.AddKey(nameWithKey, s)
